@@ -17,22 +17,22 @@ CREATE TABLE R_USER_TABLES (
     TABLE_NAME      TEXT COLLATE NOCASE,
     TABLESPACE_NAME TEXT COLLATE NOCASE,
     INI_TRANS       TEXT,
-    MAX_TRANS       REAL,
-    INITIAL_EXTENT  REAL,
-    NEXT_EXTENT     REAL,
-    MIN_EXTENTS     REAL,
-    MAX_EXTENTS     REAL,
-    NUM_ROWS        REAL,
-    BLOCKS          REAL,
-    EMPTY_BLOCKS    REAL,
-    AVG_SPACE       REAL,
-    CHAIN_CNT       REAL,
-    AVG_ROW_LEN     REAL,
-    SAMPLE_SIZE     REAL,
+    MAX_TRANS       DOUBLE,
+    INITIAL_EXTENT  DOUBLE,
+    NEXT_EXTENT     DOUBLE,
+    MIN_EXTENTS     DOUBLE,
+    MAX_EXTENTS     DOUBLE,
+    NUM_ROWS        DOUBLE,
+    BLOCKS          DOUBLE,
+    EMPTY_BLOCKS    DOUBLE,
+    AVG_SPACE       DOUBLE,
+    CHAIN_CNT       DOUBLE,
+    AVG_ROW_LEN     DOUBLE,
+    SAMPLE_SIZE     DOUBLE,
     LAST_ANALYZED   TEXT,
-    TABLE_SIZE_MB   REAL,
+    TABLE_SIZE_MB   DOUBLE,
     COMMENTS        TEXT,
-    COUNT_ROWS      REAL
+    COUNT_ROWS      DOUBLE
 );
 
 CREATE TABLE M_SYSTEM (
@@ -42,7 +42,7 @@ CREATE TABLE M_SYSTEM (
 CREATE TABLE R_ARCHIVELOG (
     ログ日付 INTEGER,
     サーバー TEXT COLLATE NOCASE,
-    サイズ   REAL,
+    サイズ   DOUBLE,
     作成日   TEXT
 );
 
@@ -51,11 +51,11 @@ CREATE TABLE R_TABLE_SPACE (
     サーバー        TEXT COLLATE NOCASE,
     REC_NO          INTEGER,
     TABLESPACE_NAME TEXT COLLATE NOCASE,
-    TOTAL           REAL,
-    USED            REAL,
-    FREE            REAL,
-    RATE            REAL,
-    MAXBYTES        REAL,
+    TOTAL           DOUBLE,
+    USED            DOUBLE,
+    FREE            DOUBLE,
+    RATE            DOUBLE,
+    MAXBYTES        DOUBLE,
     FILE_NAME       TEXT,
     PATH_NAME       TEXT,
     STAUTS          TEXT,

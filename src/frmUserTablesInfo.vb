@@ -205,9 +205,6 @@ Public Class frmUserTablesInfo
         Me.mbolStop = False
         Call Me.StartGetOraInfo()
 
-        ''TableSpce閾値チェック
-        Call Me.MDBChkTableSpce()
-
         Call basCommForm.pShowMessageLabel(Me, Me.lblMessage, False, "取得中です...", 3)
         Call basCommForm.pEnabledCommandBoutton(Me, True, False, True)
         Call Me.TextBoxReadOnly(False)
@@ -231,7 +228,6 @@ Public Class frmUserTablesInfo
         Me.cmdStop.Enabled = True
         Application.DoEvents()
 
-        Me.mbolTableSpace = True
         Me.mbolStop = False
 
         ''TableSpce閾値チェック
@@ -422,6 +418,11 @@ Public Class frmUserTablesInfo
             ' The check runs right after collection, so it reads today's rows.
             Call Me.MDBChkTableSpce()
         End If
+
+        ' Each click asks for its own collection only, so the flags are cleared for the next one.
+        Me.mbolTableCount = False
+        Me.mbolArchiveLog = False
+        Me.mbolTableSpace = False
 
         If Me.mbolStop = True Then
             Call basCommForm.pAddListBoxItem("中止しました.", Me.LstLog, True, False, True, False, False, False, True)
