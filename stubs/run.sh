@@ -19,14 +19,23 @@ tmp=$(mktemp -d)
 cat /etc/hosts "$top/stubs/hosts" > "$tmp/hosts"
 mount --bind "$tmp/hosts" /etc/hosts
 export PATH="$top/stubs/explorer:$PATH"
-display() { if [ -n "${DISPLAY:-}" ]; then "$@"; else xvfb-run -a -s "-screen 0 1280x800x24" "$@"; fi; }
+# What this command starts in the background ends with it.
+background=()
+trap 'kill "${background[@]}" 2> /dev/null' EXIT
+if [ -z "${DISPLAY:-}" ]; then
+  # Xvfb writes its display number once it takes connections.
+  Xvfb -displayfd 3 -screen 0 1280x800x24 -nolisten tcp 3> "$tmp/display" 2> /dev/null &
+  background+=($!)
+  until [ -s "$tmp/display" ]; do sleep 0.1; done
+  export DISPLAY=":$(cat "$tmp/display")"
+fi
 
 case "$mode" in
   test)
     # The settings the tests save stay out of the user's own.
     export XDG_CONFIG_HOME="$tmp/config"
     set +e
-    display dotnet test "$top/tests/braviNex.Tests.vbproj" "$@" 2>&1 | tee "$tmp/test.log"
+    dotnet test "$top/tests/braviNex.Tests.vbproj" "$@" 2>&1 | tee "$tmp/test.log"
     rc=${PIPESTATUS[0]}
     sed -nE 's/.*Failed: +([0-9]+), Passed: +([0-9]+).*/\2 passed, \1 failed/p' "$tmp/test.log" | tail -n 1
     exit "$rc"
@@ -35,8 +44,8 @@ case "$mode" in
     dotnet build "$top/src/braviNex.vbproj" -v q -nologo
     dotnet build "$top/stubs/SmtpReceiver/SmtpReceiver.vbproj" -v q -nologo
     mono "$top/stubs/SmtpReceiver/bin/Debug/net48/SmtpReceiver.exe" "${MAIL_DIR:-/tmp/braviNex-mail}" &
-    trap 'kill $! 2>/dev/null' EXIT
-    display mono "$top/src/bin/Debug/net48/braviNex.exe" "$@"
+    background+=($!)
+    mono "$top/src/bin/Debug/net48/braviNex.exe" "$@"
     ;;
   *)
     echo "usage: run.sh test | run.sh start [/S:AUTO | /S:ARCHIVE | /S:TABLESPACE]" >&2

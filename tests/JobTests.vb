@@ -172,10 +172,10 @@ Public Class JobTests
     Public Sub AccessAndLogFolder_HandTheMdbAndTheLogFolderToExplorer()
         Using objForm As New ShownForm()
             objForm.Window.cmdAccess.PerformClick()
+            Assert.Equal({MdbFile}, ExplorerPaths(1))
             objForm.Window.cmdOpenLog.PerformClick()
+            Assert.Equal({MdbFile, LogFolder}, ExplorerPaths(2))
         End Using
-
-        Assert.Equal({MdbFile, LogFolder}, ExplorerPaths(2))
     End Sub
 
     <Fact>

@@ -40,7 +40,9 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteNonQuery() As Integer
-            Return New SqliteCommand(CommandText, Connection.Connection).ExecuteNonQuery()
+            Using objCommand As New SqliteCommand(CommandText, Connection.Connection)
+                Return objCommand.ExecuteNonQuery()
+            End Using
         End Function
     End Class
 
