@@ -139,6 +139,24 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ChkSpace_ATablespaceNamedInTableSpaceIsCheckedInsteadOfTheLargest()
+        MdbExecute("INSERT INTO R_TABLE_SPACE (ログ日付, サーバー, REC_NO, TABLESPACE_NAME, TOTAL, FREE, RATE) VALUES" &
+                   " (" & Ymd(0) & ", '" & DataSource & "', 1, 'USERS', 20480, 512, 97.5)," &
+                   " (" & Ymd(0) & ", '" & DataSource & "', 2, 'SYSTEM', 4096, 2048, 50)")
+        Using objForm As New ShownForm(Entry(DataSource))
+            objForm.Window.txtTableSpace.Text = "SYSTEM"
+            objForm.Window.txtLimitNum.Text = "1"
+            objForm.Window.txtMailAddr.Text = "dba@example.com"
+            objForm.Window.chkTableSpaceSendMail.Checked = True
+            objForm.Window.cmdCheckTableSpace.PerformClick()
+
+            Assert.Empty(objForm.Log())
+        End Using
+
+        Assert.StartsWith("[通知].TableSpace=SYSTEM ", Mails().Single().Subject)
+    End Sub
+
+    <Fact>
     Public Sub LogUpkeep_ZeroDaysKeepsEveryLog()
         Directory.CreateDirectory(LogFolder)
         Dim strOld As String = Path.Combine(LogFolder, "log20200101000000.txt")
