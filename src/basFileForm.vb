@@ -33,6 +33,7 @@ Module basFileForm
         If FD.ShowDialog() = Windows.Forms.DialogResult.OK Then
             pOpenFileDialog = FD.FileName
         End If
+        FD.Dispose()
     End Function
     ''' <summary>
     ''' Returns the selected folder, or "" when the dialog is cancelled.

@@ -74,6 +74,8 @@ Module basOracle
             Return eSQLMode.eInSert
         ElseIf Sql.IndexOf(" update ") > -1 Then
             Return eSQLMode.eUpDate
+        ElseIf Sql.IndexOf(" delete ") > -1 Then
+            Return eSQLMode.eDelete
         ElseIf Sql.IndexOf(" truncate ") > -1 Then
             Return eSQLMode.eTruncate
         ElseIf Sql.IndexOf(" analyze ") > -1 Then
@@ -102,7 +104,7 @@ Module basOracle
                     Return eSQLMode.eSelect
                 ElseIf InStr(SqlA(ii), "show--") > 0 Then
                     Return eSQLMode.eSelect
-                ElseIf InStr(SqlA(ii), "sho") > 0 Then
+                ElseIf SqlA(ii) = "sho" Then
                     Return eSQLMode.eSelect
                 ElseIf InStr(SqlA(ii), "sho--") > 0 Then
                     Return eSQLMode.eSelect

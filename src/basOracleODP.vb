@@ -364,7 +364,7 @@ Friend Module basOracleODP
             strSql = strSql & " t.TABLE_NAME,c.COMMENTS "
             strSql = strSql & " from DBA_TABLES t"
             strSql = strSql & "    LEFT OUTER JOIN dba_tab_comments c"
-            strSql = strSql & "        On t.TABLE_NAME = c.TABLE_NAME "
+            strSql = strSql & "        On t.OWNER = c.OWNER And t.TABLE_NAME = c.TABLE_NAME "
 
             strSql = strSql & " Order by t.TABLE_NAME"
 
@@ -444,8 +444,10 @@ Friend Module basOracleODP
     End Function
 
     ''' <summary>
-    ''' Returns ok when the SQL text contains any data dictionary view name as a substring, compared
-    ''' in lower case. The name list is loaded on the first call and kept for later calls.
+    ''' Returns ok when the SQL text contains any data dictionary view name as a whole name, compared
+    ''' in lower case: "tab" is found in "select * from tab", not in "table". The name list is loaded
+    ''' on the first call and kept for later calls; its empty entry, left by a failed load, matches
+    ''' nothing.
     ''' </summary>
     Public Function pChkSQLtoDictionary(ByVal objConn As OracleConnection, ByVal Sql As String) As eRetCode
         pChkSQLtoDictionary = eRetCode.failed
@@ -460,7 +462,7 @@ Friend Module basOracleODP
         Sql = pReplaseCRLFtoSpace(Sql).ToLower
 
         For i = 0 To pstrOracleDicWord.Length - 1
-            If Sql.IndexOf(pstrOracleDicWord(i)) > -1 Then
+            If pstrOracleDicWord(i) <> "" AndAlso System.Text.RegularExpressions.Regex.IsMatch(Sql, "(?<![\w$#])" & System.Text.RegularExpressions.Regex.Escape(pstrOracleDicWord(i)) & "(?![\w$#])") Then
                 pChkSQLtoDictionary = eRetCode.ok
                 Exit For
             End If
@@ -687,16 +689,19 @@ Friend Module basOracleODP
             objCmd.Parameters.Add("pOwner", strOwner)
         End If
 
+        ' Another owner's keys come from the DBA views, matched on that owner.
         strSql = strSql & "   LEFT OUTER JOIN ("
         strSql = strSql & "       Select"
         strSql = strSql & "       	i.*"
-        strSql = strSql & "        FROM USER_IND_COLUMNS  i "
+        strSql = strSql & "        FROM " & If(IsNull(strOwner, True), "USER", "DBA") & "_IND_COLUMNS  i "
 
-        strSql = strSql & "           INNER JOIN USER_CONSTRAINTS con"
+        strSql = strSql & "           INNER JOIN " & If(IsNull(strOwner, True), "USER", "DBA") & "_CONSTRAINTS con"
         strSql = strSql & "	ON i.TABLE_NAME = con.TABLE_NAME"
+        If Not IsNull(strOwner, True) Then strSql = strSql & "	AND i.TABLE_OWNER = con.OWNER"
         strSql = strSql & "	AND i.INDEX_NAME = CONSTRAINT_NAME"
         strSql = strSql & ") i"
         strSql = strSql & " ON c.TABLE_NAME = i.TABLE_NAME    "
+        If Not IsNull(strOwner, True) Then strSql = strSql & " AND c.OWNER = i.TABLE_OWNER "
         strSql = strSql & " AND c.COLUMN_NAME = i.COLUMN_NAME "
 
         strSql = strSql & " Where c.TABLE_NAME = :pTbName "
@@ -816,16 +821,19 @@ Friend Module basOracleODP
             strSql = strSql & ") c "
         End If
 
+        ' Another owner's keys come from the DBA views, matched on that owner.
         strSql = strSql & "   LEFT OUTER JOIN ("
         strSql = strSql & "       Select"
         strSql = strSql & "       	i.*"
-        strSql = strSql & "        FROM USER_IND_COLUMNS  i "
+        strSql = strSql & "        FROM " & If(IsNull(strOwner, True), "USER", "DBA") & "_IND_COLUMNS  i "
 
-        strSql = strSql & "           INNER JOIN USER_CONSTRAINTS con"
+        strSql = strSql & "           INNER JOIN " & If(IsNull(strOwner, True), "USER", "DBA") & "_CONSTRAINTS con"
         strSql = strSql & "	ON i.TABLE_NAME = con.TABLE_NAME"
+        If Not IsNull(strOwner, True) Then strSql = strSql & "	AND i.TABLE_OWNER = con.OWNER"
         strSql = strSql & "	AND i.INDEX_NAME = CONSTRAINT_NAME"
         strSql = strSql & ") i"
         strSql = strSql & " ON c.TABLE_NAME = i.TABLE_NAME    "
+        If Not IsNull(strOwner, True) Then strSql = strSql & " AND c.OWNER = i.TABLE_OWNER "
         strSql = strSql & " AND c.COLUMN_NAME = i.COLUMN_NAME "
 
         strSql = strSql & " Where c.TABLE_NAME = :pTbName "
@@ -841,7 +849,7 @@ Friend Module basOracleODP
             ' names must match the placeholders present.
             If Not IsNull(strOwner, True) Then objAdapter.SelectCommand.Parameters.Add("pOwner", strOwner)
             objAdapter.SelectCommand.Parameters.Add("pTbName", If(strTbName, ""))
-            objAdapter.Fill(objTable)
+            Count = objAdapter.Fill(objTable) - 1
 
             robjGrid.DataSource = objTable
 
@@ -1603,7 +1611,8 @@ Friend Module basOracleODP
         If bolUpdate Then
 
         Else
-            pRetVal = CreateTableLogTrigger(objConn, strOwner, strTbName, strTriggerName, "UPDATE", strMsg)
+            pRetVal = CreateTableLogTrigger(objConn, strOwner, strTbName, strTriggerName, "UPDATE", rErrMsg)
+            pCreateTableName2LogTrigger = pRetVal
 
         End If
 
@@ -1681,7 +1690,7 @@ Friend Module basOracleODP
             rMsg = rMsg & vbCrLf & "のエラーがありました."
 
         Finally
-            If bolClose Then Cmd.Dispose()
+            Cmd.Dispose()
 
         End Try
 
@@ -1726,7 +1735,7 @@ Friend Module basOracleODP
             rErrMsg = rErrMsg & vbCrLf & "のエラーがありました."
 
         Finally
-            If bolClose Then Cmd.Dispose()
+            Cmd.Dispose()
 
         End Try
 
@@ -1973,12 +1982,12 @@ Friend Module basOracleODP
                         rMsg = ex.Message
                     End If
                     bolfd = True
-                Finally
-                    If bolClose Then objCmd.Dispose()
                 End Try
 
             End If
         Next
+        ' One command serves every part, so it is disposed only after the last one.
+        objCmd.Dispose()
         If bolfd Then
         Else
             pODPExecSql2DDL = eRetCode.ok
@@ -2166,9 +2175,11 @@ Friend Module basOracleODP
         Else
             strOn = "NOMONITORING"
         End If
+        rMsg = ""
         pRetVal = pODPGetMonitoringIndexName(objConn, bolOn, Index, rMsg)
         If pRetVal = eRetCode.failed Then
-            rMsg = "すべてのインデックスがモニタリング設定されています."
+            ' A failed query leaves its own message; without one, no index needed changing.
+            If rMsg = "" Then rMsg = "すべてのインデックスがモニタリング設定されています."
             Return eRetCode.failed
         End If
 
@@ -2597,9 +2608,11 @@ Friend Module basOracleODP
                     mintViewLen = pODPGetVierText2MaxLen(objConn)
                 End If
 
-            Case "M_VIEW"
+            Case "MATERIALIZED VIEW"
                 bolType = True
                 strSql = "select query ddlsource from user_mviews where mview_name = :pObjectName"
+                ' USER_MVIEWS.QUERY is a LONG column too, fetched whole.
+                objCmd.InitialLONGFetchSize = -1
             Case Else
         End Select
 
@@ -2621,8 +2634,8 @@ Friend Module basOracleODP
             objCmd.Connection = objConn
             objCmd.CommandText = strSql
 
-            If mintViewLen > 0 Then
-            End If
+            ' USER_VIEWS.TEXT is a LONG column, fetched only up to this size.
+            If mintViewLen > 0 And strTypeName = "VIEW" Then objCmd.InitialLONGFetchSize = mintViewLen
             Try
                 objDRder = objCmd.ExecuteReader
                 While objDRder.Read()
@@ -3020,6 +3033,8 @@ Friend Module basOracleODP
             rMsg = rMsg & vbCrLf & " " & ex.Message
             rMsg = rMsg & vbCrLf & "のエラーがありました."
             pODPExecuteDESC = eRetCode.failed
+        Finally
+            objCmd.Dispose()
         End Try
 
     End Function
@@ -3252,14 +3267,15 @@ Friend Module basOracleODP
     ''' <summary>
     ''' Runs one query and binds the result to objSpread as a DataTable. With bolPutExplainPlan, the
     ''' query is prefixed with EXPLAIN PLAN FOR, and five rows describing that step and the
-    ''' statement are added below the result.
+    ''' statement are added below the result. An Oracle error is handed back in rMsg.
     ''' </summary>
     Public Function pODPExecSql2SelectDataSet( _
                     ByVal Sql As String, _
                     ByVal objConn As OracleConnection, _
                     ByRef objSpread As DataGridView, _
                     Optional ByVal intNum As Integer = 0, _
-                    Optional ByVal bolPutExplainPlan As Boolean = False _
+                    Optional ByVal bolPutExplainPlan As Boolean = False, _
+                    Optional ByRef rMsg As String = Nothing _
                     ) As eRetCode
 
         pODPExecSql2SelectDataSet = eRetCode.failed
@@ -3381,6 +3397,7 @@ Friend Module basOracleODP
 
             Next
             strMsg = strMsg & vbCrLf & "のエラーがありました."
+            rMsg = strMsg
 
             Pos1 = InStr(strWork, """")
             If Pos1 > 0 Then

@@ -803,6 +803,8 @@ Public Class frmUserTablesInfo
 
                 For intListCnt = 0 To Me.LstDb.Items.Count - 1
                     intTableCount = 0
+                    ' No tables to count until this server's login succeeds and its tables are read.
+                    intAnalyzeTableCount = -1
                     ' Selecting the entry highlights the server being processed.
                     Me.LstDb.SelectedIndex = intListCnt
                     strSelectList = Me.LstDb.Items.Item(intListCnt).ToString()
@@ -840,7 +842,7 @@ Public Class frmUserTablesInfo
                             If bolAnalyze = False Then
                                 ''none
                             Else
-                                strMsg = strSQLSub & " ANALYZE TABLE を実行する."
+                                strMsg = " ANALYZE TABLE を実行する."
                                 Call basCommForm.pAddListBoxItem(
                                         strMsg, Me.LstLog,
                                         False, False, True, False, False, False, True)
@@ -883,10 +885,12 @@ Public Class frmUserTablesInfo
                                         Application.DoEvents()
 
                                         ' The stop flag is set by cmdStop during DoEvents.
-                                        ' Returning here skips closing the Oracle and MDB
-                                        ' connections and the end-time line. StartGetOraInfo still
-                                        ' logs the stop and saves the log.
+                                        ' Returning here closes the Oracle and MDB connections but
+                                        ' skips the end-time line. StartGetOraInfo still logs the
+                                        ' stop and saves the log.
                                         If Me.mbolStop = True Then
+                                            mOraConn.Close()
+                                            mMDBConn.Close()
                                             Exit Sub
                                         End If
 
@@ -1051,9 +1055,12 @@ Public Class frmUserTablesInfo
                             Try
                                 ora_dr = ora_cmd.ExecuteReader()
                                 Do While ora_dr.Read() = True
-                                    ' This stop check works like the one in the ANALYZE loop: the
-                                    ' reader and the connections are left open when it returns.
+                                    ' This stop check works like the one in the ANALYZE loop, and
+                                    ' closes the reader too.
                                     If Me.mbolStop = True Then
+                                        ora_dr.Close()
+                                        mOraConn.Close()
+                                        mMDBConn.Close()
                                         Exit Sub
                                     End If
 
@@ -1165,9 +1172,10 @@ Public Class frmUserTablesInfo
                     Me.lblMessageStatus.Text = ""
 
                     For intListIdx = 0 To intAnalyzeTableCount
-                        ' This stop check also returns before the per-server cleanup and the MDB
-                        ' close.
+                        ' This stop check also closes the connections before it returns.
                         If Me.mbolStop = True Then
+                            mOraConn.Close()
+                            mMDBConn.Close()
                             Exit Sub
                         End If
                         Me.objProgressBar.Value = intListIdx
@@ -1300,10 +1308,9 @@ Public Class frmUserTablesInfo
         Dim strResult As String = ""
         Dim strTableSpec As String = Me.txtTableSpace.Text.Trim()
 
-        ' Clearing here also drops the lines written by the collection step just before. When
-        ' called from StartGetOraInfo, the saved log file therefore holds only this check's output
-        ' plus the cleanup lines.
-        Me.LstLog.Items.Clear()
+        ' Only the ChkSpace button starts a fresh log. After a TableSpace collection the log keeps
+        ' that collection's lines, so the saved log file holds both.
+        If Me.mbolTableSpace = False Then Me.LstLog.Items.Clear()
         ' Sorting puts entries for the same server next to each other, which the strDBPrev skip
         ' below relies on.
         Me.LstDb.Sorted = True
@@ -1365,6 +1372,8 @@ Public Class frmUserTablesInfo
                     strLogDAY = basComm.pIn2String(mdb_dr("ログ日付"), False, "", False)
                 End If
                 mdb_dr.Close()
+                ' A server with no R_TABLE_SPACE rows, as after a failed login, has nothing to check.
+                If strLogDAY = "" Then Continue For
 
                 ''TableSpec指定する時
                 If strTableSpec.Length > 0 Then
@@ -1492,9 +1501,10 @@ Public Class frmUserTablesInfo
                         strMailMsg = strMailMsg & vbCrLf
                         strMailMsg = strMailMsg & vbCrLf & "Limit      : " & intLimitNum.ToString()
                         strMailMsg = strMailMsg & vbCrLf
-                        Call SendMail(strMailTitle, strMailMsg)
-
                         strResult = "メール送信しました."
+                        If SendMail(strMailTitle, strMailMsg, strMsg) = basComm.eRetCode.failed Then
+                            strResult = "メール送信に失敗しました. " & strMsg.Replace(vbCrLf, " ").Trim()
+                        End If
                         Call basCommForm.pAddListBoxItem(
                                 " " & mMSG_ERROR & strResult, Me.LstLog,
                                 False, False, True, False, False, False, True)
@@ -1535,12 +1545,13 @@ Public Class frmUserTablesInfo
 
     End Sub
 
-    Private Sub SendMail(
+    Private Function SendMail(
             strSubject As String,
-            strBody As String)
+            strBody As String,
+            Optional ByRef rErrMsg As String = "") As basComm.eRetCode
         Dim objMail As New SmtpClient
-        ' Send failures are caught and kept only in the local infMail, so this method never throws
-        ' to its callers.
+        ' Send failures are caught and handed back in rErrMsg with the failed result, so this method
+        ' never throws to its callers.
         Dim pRetVal As basComm.eRetCode = basComm.eRetCode.failed
         Dim infMail As basComm.pinfMail = Nothing
 
@@ -1563,7 +1574,7 @@ Public Class frmUserTablesInfo
 
         ' The timeout is in milliseconds, so 120000 is 2 minutes.
         infMail.intTimeOut = 120000
-        infMail.bolSMTPSSL = False
+        infMail.bolSMTPSSL = True
         infMail.SMTPPort = 587
 
         infMail.Subject = strSubject
@@ -1604,9 +1615,11 @@ Public Class frmUserTablesInfo
             Else
                 infMail.ErrMsg = ex.Message & vbCrLf & ex.InnerException.Message
             End If
+            rErrMsg = infMail.ErrMsg
         End Try
 
-    End Sub
+        Return pRetVal
+    End Function
 
     Private Sub ORAGetArchiveLogSizeToMDB()
         ''アーカイブログサイズ

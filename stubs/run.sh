@@ -4,8 +4,8 @@
 #   run.sh start [/S:AUTO | /S:ARCHIVE | /S:TABLESPACE]
 # PostgreSQL plays the Oracle server (oracle-pg.sh: database orcl, login scott/tiger). SendMail's host
 # is pointed at 127.0.0.1 by a hosts file bound over /etc/hosts in this command's own mount namespace
-# only, where SmtpReceiver takes the mail. The Explorer stand-in comes first on PATH. Without a
-# DISPLAY the window opens on Xvfb.
+# only, where SmtpReceiver takes the mail over TLS with a certificate trusted there only. The Explorer
+# stand-in comes first on PATH. Without a DISPLAY the window opens on Xvfb.
 set -euo pipefail
 top=$(cd "$(dirname "$0")/.." && pwd)
 if [ "${1:-}" != --inside ]; then
@@ -18,6 +18,19 @@ shift || true
 tmp=$(mktemp -d)
 cat /etc/hosts "$top/stubs/hosts" > "$tmp/hosts"
 mount --bind "$tmp/hosts" /etc/hosts
+# SmtpReceiver's certificate for that host, which Mono trusts in this namespace only: a copy of its
+# trusted roots with the certificate added, bound over the machine's.
+host=$(awk '!/^#/ { print $2 }' "$top/stubs/hosts")
+openssl req -x509 -newkey rsa:2048 -nodes -days 2 -subj "/CN=$host" -addext "subjectAltName=DNS:$host" \
+  -keyout "$tmp/smtp.key" -out "$tmp/smtp.crt" 2> /dev/null
+openssl pkcs12 -export -passout pass: -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 \
+  -inkey "$tmp/smtp.key" -in "$tmp/smtp.crt" -out "$tmp/smtp.pfx"
+export SMTP_CERTIFICATE="$tmp/smtp.pfx"
+trust=/usr/share/.mono/new-certs/Trust
+mkdir -p "$trust" "$tmp/trust"
+cp -r "$trust/." "$tmp/trust"
+cp "$tmp/smtp.crt" "$tmp/trust/$(openssl x509 -hash -noout -in "$tmp/smtp.crt").0"
+mount --bind "$tmp/trust" "$trust"
 export PATH="$top/stubs/explorer:$PATH"
 # What this command starts in the background ends with it.
 background=()

@@ -111,6 +111,8 @@ Public Class JobTests
         Assert.Equal(New Object() {Ymd(0), 2L, "USERS", 20480.0, 15360.0, 5120.0, 75.0, 32768.0, "users01.dbf", "/u01/oradata/orcl", "AVAILABLE", "YES", "ONLINE"}, lstRows(1))
         Assert.Equal("users02.dbf", lstRows(2)(8))
         Assert.Equal("※警告※.TableSpace=USERS :" & Now.ToString("yyyy/MM/dd"), Mails().Single().Subject)
+        ' The saved log keeps the collection's lines before the check's.
+        Assert.Contains("- TableSpace Info -", LogFileLines(LogFiles().Single()))
     End Sub
 
     <Fact>
@@ -120,7 +122,8 @@ Public Class JobTests
                    " (" & Ymd(1) & ", '" & strServer & "', 1, 'USERS', 30720, 7680, 75)," &
                    " (" & Ymd(0) & ", '" & strServer & "', 2, 'SYSTEM', 1024, 100, 90.23)," &
                    " (" & Ymd(0) & ", '" & strServer & "', 3, 'USERS', 20480, 8192, 60)")
-        Using objForm As New ShownForm(Entry(strServer))
+        ' A server listed before it with nothing collected is passed over.
+        Using objForm As New ShownForm(Entry("localhost/nothing"), Entry(strServer))
             objForm.Window.txtMailAddr.Text = "dba@example.com, ops@example.com"
             objForm.Window.cmdCheckTableSpace.PerformClick()
 
@@ -128,6 +131,11 @@ Public Class JobTests
                           " ERROR: リミット : 10.000GB を下回りました.",
                           " ERROR: 残り     : 8.000GB を下回りました.",
                           " ERROR:メール送信しました."}, objForm.Log())
+
+            ' Without a recipient no mail goes out, and the log says so.
+            objForm.Window.txtMailAddr.Text = ""
+            objForm.Window.cmdCheckTableSpace.PerformClick()
+            Assert.StartsWith(" ERROR:メール送信に失敗しました. ", objForm.Log().Last())
         End Using
 
         Dim objMail As Mail = Mails().Single()

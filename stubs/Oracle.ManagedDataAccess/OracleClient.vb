@@ -77,6 +77,8 @@ Namespace Global.Oracle.ManagedDataAccess.Client
         Public Property CommandText As String = ""
         Public Property CommandTimeout As Integer = 0
         Public Property BindByName As Boolean = False
+        ' PostgreSQL has no LONG columns: every value is fetched whole, whatever this says.
+        Public Property InitialLONGFetchSize As Integer = 0
         Public ReadOnly Property Parameters As New Dictionary(Of String, Object)
 
         Private Function Execute(Of T)(run As Func(Of NpgsqlCommand, T)) As T

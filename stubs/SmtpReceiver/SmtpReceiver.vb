@@ -1,10 +1,15 @@
 ' Stand-in for the mail server that SendMail names: a small SMTP receiver that listens on 127.0.0.1
-' (port 587 unless told another), holds the plain SMTP dialogue (no TLS, no AUTH offered) and writes
-' each message, as received, into a file of its own in the folder it is given.
+' (port 587 unless told another), holds the SMTP dialogue (no AUTH offered) and, as a server on the
+' submission port does, takes a message only after STARTTLS, with the certificate in the PKCS#12 file
+' (no password) that SMTP_CERTIFICATE names. It writes each message, as received, into a file of its
+' own in the folder it is given.
 '   SmtpReceiver.exe FOLDER [PORT]    runs until its process ends
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
 Imports System.Net.Sockets
+Imports System.Security.Authentication
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Threading
 
@@ -13,6 +18,7 @@ Public Class SmtpReceiver
 
     Private ReadOnly mListener As TcpListener
     Private ReadOnly mFolder As String
+    Private ReadOnly mCertificate As New X509Certificate2(Environment.GetEnvironmentVariable("SMTP_CERTIFICATE"), "")
     Private mCount As Integer = 0
 
     Public Sub New(strFolder As String, Optional intPort As Integer = 587)
@@ -35,7 +41,14 @@ Public Class SmtpReceiver
         Try
             Do
                 Dim objClient As TcpClient = mListener.AcceptTcpClient()
-                ThreadPool.QueueUserWorkItem(Sub() Serve(objClient))
+                ThreadPool.QueueUserWorkItem(
+                    Sub()
+                        Try
+                            Serve(objClient)
+                        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is AuthenticationException
+                            ' The sender broke off, or refused the certificate.
+                        End Try
+                    End Sub)
             Loop
         Catch ex As SocketException
             ' The listener was stopped.
@@ -46,7 +59,8 @@ Public Class SmtpReceiver
     Private Sub Serve(objClient As TcpClient)
         Dim objEncoding As Encoding = Encoding.GetEncoding("ISO-8859-1")
         Using objClient
-            Dim objStream As NetworkStream = objClient.GetStream()
+            Dim objStream As Stream = objClient.GetStream()
+            Dim bolTls As Boolean = False
             Dim objReader As New StreamReader(objStream, objEncoding)
             Dim objWriter As New StreamWriter(objStream, objEncoding) With {.NewLine = vbCrLf, .AutoFlush = True}
             Dim objMessage As StringBuilder = Nothing
@@ -68,7 +82,17 @@ Public Class SmtpReceiver
                 End If
                 Select Case strLine.Split(" "c)(0).ToUpperInvariant()
                     Case "EHLO", "HELO"
-                        objWriter.WriteLine("250 localhost")
+                        objWriter.WriteLine(If(bolTls, "250 localhost", "250-localhost" & vbCrLf & "250 STARTTLS"))
+                    Case "STARTTLS"
+                        objWriter.WriteLine("220 Ready to start TLS")
+                        Dim objTls As New SslStream(objStream)
+                        objTls.AuthenticateAsServer(mCertificate)
+                        objStream = objTls
+                        bolTls = True
+                        objReader = New StreamReader(objStream, objEncoding)
+                        objWriter = New StreamWriter(objStream, objEncoding) With {.NewLine = vbCrLf, .AutoFlush = True}
+                    Case "MAIL"
+                        objWriter.WriteLine(If(bolTls, "250 OK", "530 Must issue a STARTTLS command first"))
                     Case "DATA"
                         objMessage = New StringBuilder()
                         objWriter.WriteLine("354 End data with <CR><LF>.<CR><LF>")
