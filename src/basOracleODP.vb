@@ -1630,8 +1630,6 @@ Friend Module basOracleODP
         Dim Sql As String = ""
         Dim Cmd As New OracleCommand
 
-        Dim bolClose As Boolean = False
-
         If Not IsNull(strOwner, True) Then
             If InStr(strOwner, ".") = 0 Then
                 strOwner &= "."
@@ -1680,7 +1678,6 @@ Friend Module basOracleODP
         Try
 
             Cmd.ExecuteNonQuery()
-            bolClose = True
             CreateTableLogTrigger = eRetCode.ok
 
         Catch ex As Exception
@@ -1713,7 +1710,6 @@ Friend Module basOracleODP
         Dim strTriggerName As String = ""
         Dim strSql As String = ""
         Dim Cmd As New OracleCommand
-        Dim bolClose As Boolean = False
 
         strTriggerName = "TRG_" & strTbName & "_UPD"
 
@@ -1725,7 +1721,6 @@ Friend Module basOracleODP
         Try
 
             Cmd.ExecuteNonQuery()
-            bolClose = True
             pDeleteTableName2LogTrigger = eRetCode.ok
 
         Catch ex As Exception
@@ -1900,7 +1895,6 @@ Friend Module basOracleODP
         Dim objCmd As New OracleCommand()
         Dim strEx As String = ""
         Dim intC As Integer = 0
-        Dim bolClose As Boolean = False
         Dim TSql() As String
         Dim bolfd As Boolean = False
         Dim intPos As Integer = 0
@@ -1968,7 +1962,6 @@ Friend Module basOracleODP
                 Try
 
                     rCount = objCmd.ExecuteNonQuery()
-                    bolClose = True
                     ' Parts are numbered from 1 by their position after the split, blank parts
                     ' included.
                     rMsg = rMsg & vbCrLf & (intC + 1).ToString & " のSQL文、正常終了しました."
@@ -2607,6 +2600,8 @@ Friend Module basOracleODP
                 If mintViewLen = -1 Then
                     mintViewLen = pODPGetVierText2MaxLen(objConn)
                 End If
+                ' USER_VIEWS.TEXT is a LONG column, fetched only up to this size.
+                objCmd.InitialLONGFetchSize = mintViewLen
 
             Case "MATERIALIZED VIEW"
                 bolType = True
@@ -2634,8 +2629,8 @@ Friend Module basOracleODP
             objCmd.Connection = objConn
             objCmd.CommandText = strSql
 
-            ' USER_VIEWS.TEXT is a LONG column, fetched only up to this size.
-            If mintViewLen > 0 And strTypeName = "VIEW" Then objCmd.InitialLONGFetchSize = mintViewLen
+            If mintViewLen > 0 Then
+            End If
             Try
                 objDRder = objCmd.ExecuteReader
                 While objDRder.Read()
