@@ -1,8 +1,8 @@
 Module basCommNet4
     ' ****************************************************************
-    '     PURPOSE: ÇˇÇÎï™?ÇœWait.
+    '     PURPOSE: Waits while the form goes on handling its events.
     '
-    '      INPUT: ÅQ  cWait: Wait ?:HZECÇÌÇÆ?:Åié¨
+    '      INPUT: mSec: the wait in milliseconds
     ' ****************************************************************
     Public Sub pSleepDoEvents(ByVal mSec As Long)
         Dim i As Long
@@ -15,8 +15,8 @@ Module basCommNet4
 
     ' ****************************************************************
     '     PURPOSE: Unescape
-    '      INPUT: ÅQ
-    '     OUTPUT: ÅQ
+    '      INPUT: strIn: URL-encoded text
+    '     OUTPUT: the decoded text
     ' ****************************************************************
     Public Function pURLDecode(ByVal strIn As String) As String
         ' Set first so a decoding exception returns the input unchanged.
