@@ -397,7 +397,7 @@ Public Class frmUserTablesInfo
 
     Private Sub StartGetOraInfo()
 
-        Dim intMASS As Integer
+        Dim intLogDayNum As Integer
 
         If Me.mbolTableCount = False Then
             ''none
@@ -431,12 +431,12 @@ Public Class frmUserTablesInfo
         End If
 
         ''Logファイルを削除する
-        intMASS = basComm.pIn2Number(Me.txtLogDayNum.Text)
+        intLogDayNum = basComm.pIn2Number(Me.txtLogDayNum.Text)
         ' 0 keeps log files forever, matching the form's label.
-        If intMASS = 0 Then
+        If intLogDayNum = 0 Then
             ''none
         Else
-            Call Me.LogFileDelete(intMASS)
+            Call Me.LogFileDelete(intLogDayNum)
         End If
 
         ''ログの保存する
@@ -450,7 +450,7 @@ Public Class frmUserTablesInfo
         Dim pathAppSettingFolder As String
         Dim pathAppSettingFile As String
         Dim strMemo As String
-        Dim surPan As Integer = 0
+        Dim intColonPos As Integer = 0
         Dim strKey As String
         Dim strVal As String = ""
         Dim dblVal As Double = 0.0
@@ -486,11 +486,11 @@ Public Class frmUserTablesInfo
 
                         ' Only the first colon splits the line, so values with colons, such as
                         ' host:port/db, stay whole.
-                        surPan = InStr(strMemo, ":")
-                        If surPan > 0 Then
+                        intColonPos = InStr(strMemo, ":")
+                        If intColonPos > 0 Then
                             ' The key keeps its colon, which is why the Case labels end with ":".
-                            strKey = Mid(strMemo, 1, surPan)
-                            strVal = Mid(strMemo, surPan + 1)
+                            strKey = Mid(strMemo, 1, intColonPos)
+                            strVal = Mid(strMemo, intColonPos + 1)
                             dblVal = basComm.pIn2Number(strVal)
                             ' Boolean.ToString writes "True", so any casing of TRUE counts as set
                             ' and anything else as unset.
