@@ -282,7 +282,7 @@ Public Class frmUserTablesInfo
         Dim strPassword As String = Me.TxtPassword.Text
         Dim strMsg As String = ""
         Dim strDBInf As String = ""
-        Dim strVal As MsgBoxResult = MsgBoxResult.No
+        Dim retAnswer As DialogResult = DialogResult.No
 
         ' The login is tested and closed at once. The entry is offered for the list only after a
         ' successful connection.
@@ -295,10 +295,10 @@ Public Class frmUserTablesInfo
         Call basOracleODP.pODPOraDisConnect(Me.mOraConn, strMsg)
 
         strMsg = "接続できました." & vbCrLf & "サーバーリストに追加しますか"
-        strVal = CType(MessageBox.Show(Me, strMsg, "確認",
-                MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation), MsgBoxResult)
+        retAnswer = MessageBox.Show(Me, strMsg, "確認",
+                MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
 
-        If strVal = MsgBoxResult.No Then Exit Sub
+        If retAnswer = DialogResult.No Then Exit Sub
 
         ' Entries are server padded to 30, a tab, user padded to 100, a tab, then the Base64
         ' password. Readers split on tabs, need exactly 3 parts and trim the padding.
@@ -583,12 +583,12 @@ Public Class frmUserTablesInfo
                 sw.WriteLine("USER:" & Me.TxtUser.Text)
                 sw.WriteLine("PASSWORD:" & basComm.pBase64Encord(Me.TxtPassword.Text, "UTF-8"))
                 sw.WriteLine("ANALYZE:" & Me.ChkAnalyze.Checked.ToString())
-                sw.WriteLine("INTERVAL_DAY:" & Me.txtIntervalDay.Text.ToString())
-                sw.WriteLine("LOG_DAY_NUM:" & Me.txtLogDayNum.Text.ToString())
-                sw.WriteLine("TABLESPACE:" & Me.txtTableSpace.Text.ToString())
-                sw.WriteLine("LIMIT_NUM:" & Me.txtLimitNum.Text.ToString())
+                sw.WriteLine("INTERVAL_DAY:" & Me.txtIntervalDay.Text)
+                sw.WriteLine("LOG_DAY_NUM:" & Me.txtLogDayNum.Text)
+                sw.WriteLine("TABLESPACE:" & Me.txtTableSpace.Text)
+                sw.WriteLine("LIMIT_NUM:" & Me.txtLimitNum.Text)
                 sw.WriteLine("TABLESPACE_SENDMAIL:" & Me.chkTableSpaceSendMail.Checked.ToString())
-                sw.WriteLine("MAIL_ADDR:" & Me.txtMailAddr.Text.ToString())
+                sw.WriteLine("MAIL_ADDR:" & Me.txtMailAddr.Text)
 
                 sw.Close()
 
