@@ -1015,9 +1015,9 @@ Friend Module basOracleODP
                 End Select
             Next
 
-            ' Thirteen is the number of audit column names checked above. When all exist, there is
-            ' nothing to add.
-            If infAdd.intFindCount = 13 Then
+            ' pFD_ADD_COUNT is the number of audit column names checked above. When all exist, there
+            ' is nothing to add.
+            If infAdd.intFindCount = pFD_ADD_COUNT Then
                 'Fieldがすでにある.
             Else
 
