@@ -2447,7 +2447,7 @@ Friend Module basOracleODP
         Dim strLogName As String = "LOG_" & strTbName
         Dim strWork As String = ""
         Dim strField As String = ""
-        Dim strCRLF As String = vbLf
+        Dim strLF As String = vbLf
 
 
         ReDim infFd(0)
@@ -2467,65 +2467,65 @@ Friend Module basOracleODP
 
         For Pos = 0 To 1
             If Pos = 0 Then
-                Sql = "CREATE OR REPLACE TRIGGER " & strTriggerName & strCRLF
-                Sql = Sql & "        BEFORE INSERT" & strCRLF
+                Sql = "CREATE OR REPLACE TRIGGER " & strTriggerName & strLF
+                Sql = Sql & "        BEFORE INSERT" & strLF
                 strWork = " :NEW."
             Else
-                Sql = "CREATE OR REPLACE TRIGGER " & strTriggerName & "_UPD" & strCRLF
-                Sql = Sql & "        BEFORE UPDATE OR DELETE " & strCRLF
+                Sql = "CREATE OR REPLACE TRIGGER " & strTriggerName & "_UPD" & strLF
+                Sql = Sql & "        BEFORE UPDATE OR DELETE " & strLF
                 ' :OLD holds the row as it was, the only row image a delete has.
                 strWork = " :OLD."
             End If
 
 
-            Sql = Sql & "   ON " & strTbName & strCRLF
-            Sql = Sql & "   REFERENCING OLD AS OLD NEW AS NEW" & strCRLF
-            Sql = Sql & "   FOR EACH ROW " & strCRLF
-            Sql = Sql & "   DECLARE " & strCRLF
-            Sql = Sql & "   varMODE VARCHAR2(10); " & strCRLF
-            Sql = Sql & " BEGIN" & strCRLF
-            Sql = Sql & "   IF INSERTING THEN " & strCRLF
-            Sql = Sql & "       varMODE := 'INSERT';" & strCRLF
-            Sql = Sql & "   ELSIF DELETING THEN " & strCRLF
-            Sql = Sql & "       varMODE := 'DELETE';" & strCRLF
-            Sql = Sql & "   ELSE" & strCRLF
-            Sql = Sql & "       varMODE := 'UPDATE';" & strCRLF
+            Sql = Sql & "   ON " & strTbName & strLF
+            Sql = Sql & "   REFERENCING OLD AS OLD NEW AS NEW" & strLF
+            Sql = Sql & "   FOR EACH ROW " & strLF
+            Sql = Sql & "   DECLARE " & strLF
+            Sql = Sql & "   varMODE VARCHAR2(10); " & strLF
+            Sql = Sql & " BEGIN" & strLF
+            Sql = Sql & "   IF INSERTING THEN " & strLF
+            Sql = Sql & "       varMODE := 'INSERT';" & strLF
+            Sql = Sql & "   ELSIF DELETING THEN " & strLF
+            Sql = Sql & "       varMODE := 'DELETE';" & strLF
+            Sql = Sql & "   ELSE" & strLF
+            Sql = Sql & "       varMODE := 'UPDATE';" & strLF
             Sql = Sql & "   END IF;"
-            Sql = Sql & strCRLF
+            Sql = Sql & strLF
 
-            Sql = Sql & " INSERT INTO " & strOwner & strLogName & strCRLF
+            Sql = Sql & " INSERT INTO " & strOwner & strLogName & strLF
             Sql = Sql & " (" & vbCrLf
             ' CREATE_RECORD_MODE is skipped here and added once at the end, which keeps the column
             ' list and the VALUES list the same length.
             For Count = 0 To UBound(infFd)
 
                 If Count = 0 Then
-                    Sql = Sql & "  " & infFd(Count).FieldName & strCRLF
+                    Sql = Sql & "  " & infFd(Count).FieldName & strLF
 
                 Else
                     If UCase(infFd(Count).FieldName) = "CREATE_RECORD_MODE" Then
                         Continue For
                     End If
-                    Sql = Sql & "," & infFd(Count).FieldName & strCRLF
+                    Sql = Sql & "," & infFd(Count).FieldName & strLF
                 End If
             Next
 
-            Sql = Sql & " , CREATE_RECORD_MODE" & strCRLF
+            Sql = Sql & " , CREATE_RECORD_MODE" & strLF
 
             Sql = Sql & ") "
 
-            Sql = Sql & " VALUES(" & strCRLF
+            Sql = Sql & " VALUES(" & strLF
             For Count = 0 To UBound(infFd)
 
                 strField = strWork & infFd(Count).FieldName
 
                 If Count = 0 Then
-                    Sql = Sql & strField & strCRLF
+                    Sql = Sql & strField & strLF
                 Else
                     If UCase(infFd(Count).FieldName) = "CREATE_RECORD_MODE" Then
                         Continue For
                     End If
-                    Sql = Sql & "," & strField & strCRLF
+                    Sql = Sql & "," & strField & strLF
                 End If
 
             Next
@@ -2533,8 +2533,8 @@ Friend Module basOracleODP
             ' Matches CREATE_RECORD_MODE, which was added last to the column list.
             Sql = Sql & ", varMODE "
 
-            Sql = Sql & " );" & strCRLF
-            Sql = Sql & "END;" & strCRLF
+            Sql = Sql & " );" & strLF
+            Sql = Sql & "END;" & strLF
 
             ' bolChkSeparator is False so the trigger body is not split at its ";". The result is
             ' overwritten on each pass, so the returned code is that of the second trigger.
