@@ -62,7 +62,6 @@ Module basFileForm
         Dim strDirLink$ = System.Environment.GetFolderPath(Environment.SpecialFolder.SendTo)
         Dim strProgram$ = Application.ExecutablePath
         Dim strExeLink = basFile.pAdd_PathFile(strDirLink, basFile.pGetApp2RouteExecuteName & ".lnk")
-        Dim lngRet As IntPtr = 0
         If IsNull(strLinkAdd, True) = False Then strExeLink = basFile.pAdd_PathFile(strDirLink, basFile.pGetApp2RouteExecuteName & strLinkAdd & ".lnk")
         'コマンドのLink用のオブジェクトを作り、リンクファイルのパスを設定する.
         Try

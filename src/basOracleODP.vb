@@ -660,9 +660,7 @@ Friend Module basOracleODP
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
         Dim Count As Integer = -1
-        Dim Pos As Integer = 0
         Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
 
         ReDim rinfFd(0)
         rErrMsg = ""
@@ -786,11 +784,7 @@ Friend Module basOracleODP
 
         Dim strSql As String = ""
         Dim objCmd As New OracleCommand
-        Dim objDRder As OracleDataReader = Nothing
         Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
         Dim objTable As New DataTable
         Dim objAdapter As OracleDataAdapter = Nothing
 
@@ -879,9 +873,6 @@ Friend Module basOracleODP
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
         Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
 
         ReDim rinfTrg(0)
         rErrMsg = ""
@@ -950,18 +941,14 @@ Friend Module basOracleODP
                                   ByRef rErrMsg As String) As eRetCode
 
         pODPCreateTableName2LogField = eRetCode.ok
-        Dim Pos As Integer = 0
         Dim Count As Integer = 0
         Dim strMsg As String = ""
         Dim infFd() As pinfFd = Nothing
         Dim infAdd As minfAddFd
         Dim infAddFd As pinfFd
-        Dim timeout As Integer = 0
 
         ReDim infFd(0)
         SetinfAddField(infAdd)
-
-        timeout = objConn.ConnectionTimeout
 
         pRetVal = pODPGetTableName2ColumnInfo(objConn, strOwner, strTbName, infFd, strMsg)
         If pRetVal = eRetCode.ok Then
@@ -1245,18 +1232,14 @@ Friend Module basOracleODP
     Public Function pODPDeleteTableName2LogField(ByVal objConn As OracleConnection, ByVal strTbName As String, ByRef rErrMsg As String) As eRetCode
 
         pODPDeleteTableName2LogField = eRetCode.ok
-        Dim Pos As Integer = 0
         Dim Count As Integer = 0
         Dim strMsg As String = ""
         Dim infFd() As pinfFd = Nothing
         Dim infAdd As minfAddFd
         Dim infAddFd As pinfFd
-        Dim timeout As Integer = 0
 
         ReDim infFd(0)
         SetinfAddField(infAdd)
-
-        timeout = objConn.ConnectionTimeout
 
         pRetVal = pODPGetTableName2ColumnInfo(objConn, "", strTbName, infFd, strMsg)
         If pRetVal = eRetCode.ok Then
@@ -1584,7 +1567,6 @@ Friend Module basOracleODP
     Public Function pCreateTableName2LogTrigger(ByVal objConn As OracleConnection, ByVal strOwner As String, ByVal strTbName As String, ByRef rErrMsg As String) As eRetCode
 
         pCreateTableName2LogTrigger = eRetCode.ok
-        Dim Pos As Integer = 0
         Dim Count As Integer = 0
         Dim strMsg As String = ""
         Dim infFd() As pinfTrg = Nothing
@@ -1751,9 +1733,6 @@ Friend Module basOracleODP
         Dim strSql As String = ""
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
-        Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
         Dim strTem As String = ""
         Dim strOwner As String = ""
         Dim PosOwner As Integer = InStr(strTbName, ".")
@@ -1843,10 +1822,6 @@ Friend Module basOracleODP
         Dim strSql As String = ""
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
-        Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
 
 
         strSql = "Select COUNT(*) RECCOUNT From " & strTbName
@@ -2003,10 +1978,6 @@ Friend Module basOracleODP
         Dim strSql As String = ""
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
-        Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
 
 
         strSql = "Select * "
@@ -2053,9 +2024,6 @@ Friend Module basOracleODP
         Dim objCmd As New OracleCommand
         Dim objDRder As OracleDataReader = Nothing
         Dim Count As Integer = -1
-        Dim Pos As Integer = 0
-        Dim strNullIs As String = ""
-        Dim strIndexName As String = ""
 
         ReDim rUserName(0)
 
@@ -2156,7 +2124,6 @@ Friend Module basOracleODP
         pODPIndexMonitoring = eRetCode.failed
 
         Dim Index() As String
-        Dim intC As Integer = -1
         Dim Sql As String = ""
         Dim Count As Integer = 0
         Dim strOn As String = ""
@@ -2629,8 +2596,6 @@ Friend Module basOracleODP
             objCmd.Connection = objConn
             objCmd.CommandText = strSql
 
-            If mintViewLen > 0 Then
-            End If
             Try
                 objDRder = objCmd.ExecuteReader
                 While objDRder.Read()
@@ -2739,7 +2704,6 @@ Friend Module basOracleODP
 
         Dim strWork As String = ""
         Dim strSql As String = "select host_name from v$instance"
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -2769,7 +2733,6 @@ Friend Module basOracleODP
 
         Dim strWork As String = ""
         Dim strSql As String = ""
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -2806,7 +2769,6 @@ Friend Module basOracleODP
         pODPGetOraArchiveMode = eRetCode.failed
 
         Dim strSql As String = "select name,created,log_mode from v$database"
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -2843,7 +2805,6 @@ Friend Module basOracleODP
         pODPGetOraArchiveLogSize = eRetCode.failed
 
         Dim strSql As String = ""
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -3044,7 +3005,6 @@ Friend Module basOracleODP
         pODPGetTableComment = ""
 
         Dim strSql As String = ""
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -3106,7 +3066,6 @@ Friend Module basOracleODP
         pODPGetOraVersion = ""
 
         Dim strSql As String = ""
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -3137,7 +3096,6 @@ Friend Module basOracleODP
         pODPGetOraStartUpTime = ""
 
         Dim strSql As String = ""
-        Dim Count As Integer = -1
         Dim objCmd As New OracleCommand
         Dim objRecd As OracleDataReader = Nothing
 
@@ -3279,12 +3237,9 @@ Friend Module basOracleODP
         Dim objCmd As New OracleCommand()
         Dim objDRder As OracleDataReader = Nothing
         Dim strMsg As String = ""
-        Dim Count As Integer = 0
         Dim stpw As New Stopwatch
         Dim stpwElapsedTime As New TimeSpan
         Dim intNo As Integer = 0
-        Dim bolfd As Boolean = False
-        Dim intStopNum As Integer = intNum
         Dim intViewLen As Integer = 0
         Dim strWork As String = ""
         Dim tmpTable As New DataTable
@@ -3372,7 +3327,6 @@ Friend Module basOracleODP
             End If
         Catch exOR As OracleException
             Dim colErr As OracleErrorCollection = Nothing
-            Dim objErr As OracleError = Nothing
             Dim Pos1 As Integer = 0
             Dim Pos2 As Integer = 0
             Dim strTim As String = ""

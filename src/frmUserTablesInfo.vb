@@ -701,7 +701,6 @@ Public Class frmUserTablesInfo
             Optional ByRef rMsg As String = "") As basComm.eRetCode
 
         Dim rtnCode As basComm.eRetCode = basComm.eRetCode.failed
-        Dim bolChk As Boolean = False
         Dim strMDBFile As String
 
         strMDBFile = Me.GetMDBFileFull()
@@ -714,7 +713,6 @@ Public Class frmUserTablesInfo
             rMsg = "指定のファイルが存在していません."
             rMsg = rMsg & vbCrLf & "管理者に連絡してください."
         Else
-            bolChk = True
             ''MDBコネクション設定
             pRetVal = basAccessDB.pOLEDBConnectDB(strMDBFile, Me.mMDBConn, "", "", False)
         End If
@@ -1624,9 +1622,7 @@ Public Class frmUserTablesInfo
     Private Sub ORAGetArchiveLogSizeToMDB()
         ''アーカイブログサイズ
         Dim strSQL As String = ""
-        Dim strSQLSub As String = ""
         Dim intListCnt As Integer = 0
-        Dim intCounter As Integer = 0
         Dim strSelectList As String = ""
         Dim strLstValue() As String = Nothing
         Dim strMsg As String = ""
@@ -1636,9 +1632,7 @@ Public Class frmUserTablesInfo
         Dim ora_dr As OracleDataReader = Nothing
         Dim lngYYYYMMDD As Long = basComm.pIn2Number(Now.ToString("yyyyMMdd"))
         Dim mdb_cmd As New OleDbCommand
-        Dim intTableCount As Integer = 0
         Dim dtmLogDate As DateTime = Now()
-        Dim dblLogSize As Double = 0
         Dim lngLogDate As Long = 0
 
         ''最初にメッセージを表示してポップアップさせる
@@ -1809,9 +1803,7 @@ Public Class frmUserTablesInfo
     Private Sub ORAGetTableSpaceToMDB()
         ''テーブルスペース情報
         Dim strSQL As String = ""
-        Dim strSQLSub As String = ""
         Dim intListCnt As Integer = 0
-        Dim intCounter As Integer = 0
         Dim strSelectList As String = ""
         Dim strLstValue() As String = Nothing
         Dim strMsg As String = ""
@@ -1823,8 +1815,6 @@ Public Class frmUserTablesInfo
         Dim mdb_cmd As New OleDbCommand
         Dim intTableCount As Integer = 0
         Dim dtmLogDate As DateTime = Now()
-        Dim dblLogSize As Double = 0
-        Dim lngLogDate As Long = 0
         Dim dblMB_1MB As Double = 1048576
 
         ''最初にメッセージを表示してポップアップさせる

@@ -18,12 +18,6 @@ Namespace Global.Oracle.ManagedDataAccess.Client
         Public Property ConnectionString As String = ""
         Friend Connection As NpgsqlConnection
 
-        Public ReadOnly Property ConnectionTimeout As Integer
-            Get
-                Return New NpgsqlConnectionStringBuilder().Timeout
-            End Get
-        End Property
-
         Public Sub Open()
             Dim builder As New NpgsqlConnectionStringBuilder()
             For Each part As String In ConnectionString.Split(";"c)
