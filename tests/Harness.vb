@@ -164,6 +164,9 @@ Friend Module Harness
     ''' </summary>
     Public Function CloseByClick(objProgram As Process) As Boolean
         Dim strWindow As String = XDoTool("search --sync --name ""^braviNex ver\.1\.0\.0\.0$""")
+        ' A user clicks once the window has settled: under Mono, a close while the window is still
+        ' in its Shown handler ends the window but leaves the program running.
+        Threading.Thread.Sleep(2000)
         For intTry As Integer = 1 To 20
             XDoTool("mousemove --window " & strWindow & " 450 20 click 1")
             If objProgram.WaitForExit(1000) Then Return True
